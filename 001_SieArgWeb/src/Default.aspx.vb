@@ -852,7 +852,8 @@ Partial Public Class _Default
     Public Sub MostrarPDF(ByVal strPDFname As String)
         ' strPDFname arrives as the report code. This rebuilds the same local path that
         ' TraerArchivo wrote, so the two must change together.
-        strPDFname = strRepPath & "RepDown" & strPDFname & ".pdf"
+        ' Rooted, as the download wrote it: Mono finds no file by a relative path with a drive letter.
+        strPDFname = IO.Path.GetFullPath(strRepPath & "RepDown" & strPDFname & ".pdf")
         'Abrimos el archivo bajado en la ruta designada "strRepPath"
         bolError = False
         If IO.File.Exists(strPDFname) Then
@@ -864,7 +865,7 @@ Partial Public Class _Default
             Response.ClearHeaders()
             Response.Cache.SetCacheability(System.Web.HttpCacheability.Public)
             Response.ContentType = "Application/pdf"
-            Response.AddHeader("Content Length", file.Length.ToString())
+            Response.AddHeader("Content-Length", file.Length.ToString())
             ' "inline" asks the browser to show the PDF rather than save it.
             Response.AddHeader("Content-Disposition", "inline; filename=" & file.Name)
             Response.WriteFile(file.FullName)
