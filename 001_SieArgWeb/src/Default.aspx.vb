@@ -45,6 +45,10 @@ Partial Public Class _Default
     Private strDes As String
     Private strUrl As String
     Private strPsw As String
+    ' One request's branch server, password and error state: these hide Module1's members of the
+    ' same names, which every other request would overwrite meanwhile.
+    Private mstrSvrSql, mPswCap As String
+    Private bolError As Boolean
 
 
     Protected Sub Page_Load(sender As Object, e As System.EventArgs) Handles Me.Load
@@ -778,6 +782,7 @@ Partial Public Class _Default
         End If
     End Function
     Public Sub MandarPeticion(ByVal strRep As String, ByVal strServidor As String)
+        Dim tcpClient As New System.Net.Sockets.TcpClient
         Try
             Dim ip_address As IPAddress
             Dim stream As Sockets.NetworkStream
@@ -789,7 +794,6 @@ Partial Public Class _Default
 
             strServidor = strServidor.Replace("http://", "")
             strServidor = strServidor.Split(":"c)(0)
-            Dim tcpClient As New System.Net.Sockets.TcpClient
             strVersion = strServidor
             ip_address = Nothing
             ' A literal IP address is used as is. A host name is resolved to its first IPv4
@@ -828,17 +832,18 @@ Partial Public Class _Default
             tcpClient.Close()
         Catch ex As Exception
             bolError = True
-
+            tcpClient.Close()
         End Try
     End Sub
 
     Public Sub TraerArchivo(ByVal strRep As String, ByVal strServidor As String)
         Dim strOrig As String
         Dim strFilePDF As String
-        ' Both names depend only on the report code. For example, "03" downloads Rep03.pdf from
-        ' the branch URL to RepDown03.pdf under strRepPath, overwriting any earlier copy.
+        ' The local name adds the branch key, so that users of two branches never share a file. For
+        ' example, "03" of branch 001 downloads Rep03.pdf from the branch URL to RepDown03_001.pdf
+        ' under strRepPath, overwriting any earlier copy.
         strOrig = strServidor & "/Reps/Pos/Rep" & strRep & ".pdf"
-        strFilePDF = strRepPath & "RepDown" & strRep & ".pdf"
+        strFilePDF = strRepPath & "RepDown" & strRep & "_" & strCve & ".pdf"
         bolError = False
         Try
             ' The download uses an empty user name and password, no progress dialog, a 500 ms
@@ -853,7 +858,7 @@ Partial Public Class _Default
         ' strPDFname arrives as the report code. This rebuilds the same local path that
         ' TraerArchivo wrote, so the two must change together.
         ' Rooted, as the download wrote it: Mono finds no file by a relative path with a drive letter.
-        strPDFname = IO.Path.GetFullPath(strRepPath & "RepDown" & strPDFname & ".pdf")
+        strPDFname = IO.Path.GetFullPath(strRepPath & "RepDown" & strPDFname & "_" & strCve & ".pdf")
         'Abrimos el archivo bajado en la ruta designada "strRepPath"
         bolError = False
         If IO.File.Exists(strPDFname) Then

@@ -29,6 +29,10 @@ Public Class _Default
     Dim strDes As String
     Dim strUrl As String
     Dim strPsw As String
+    ' One request's branch server, password, error state and report: these hide Module1's members
+    ' of the same names, which every other request would overwrite meanwhile.
+    Dim mstrSvrSql, mPswCap, mstrCnnBDPdv, mImpSvr, strPDFname As String
+    Dim bolError As Boolean
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Not Page.IsPostBack Then
@@ -588,6 +592,9 @@ Public Class _Default
                 darPdv.Close()
                 cnnBDPdv.Close()
                 cnnBDPdv.Dispose()
+            Else
+                ' No row read: the connection, if opened, is closed all the same, with its reader.
+                cnnBDPdv.Close()
             End If
         End Try
     End Sub

@@ -28,6 +28,13 @@ Public Class SieArgWebTests
     End Sub
 
     <Fact>
+    Public Sub AReport_WhileOtherUsersTypeWrongPasswords_IsStillShown()
+        Using answer = Stack.PressWhileOthersAreRefused("SieArgWeb", "btn01", "uno", "btn02", "dos")
+            Assert.Contains("(Reporte 01)", answer.Content.ReadAsStringAsync().Result)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AWrongPassword_IsRefused()
         Assert.Equal("Contraseña inválida...", Stack.Message(Stack.Press("SieArgWeb", "btn01", "dos").Content.ReadAsStringAsync().Result))
     End Sub

@@ -49,6 +49,13 @@ Public Class SiePdvWebTests
     End Sub
 
     <Fact>
+    Public Sub AReport_WhileOtherUsersTypeWrongPasswords_IsStillItsOwn()
+        Using answer = Stack.PressWhileOthersAreRefused("SiePdvWeb", "btn27", "uno", "btn11", "dos")
+            Assert.Contains("(Sucursal: " & Branch & ")", answer.Content.ReadAsStringAsync().Result)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AWrongPassword_IsRefused_AndOnBtn17WithItsAlert()
         Dim page = Stack.Press("SiePdvWeb", "btn17", "dos").Content.ReadAsStringAsync().Result
         Assert.Equal("Contraseña inválida...", Stack.Message(page))

@@ -7,7 +7,8 @@ Public Class Stack
 
     ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "..", ".."))
     ReadOnly Run As String = Path.Combine(Path.GetTempPath(), "backend-" & Guid.NewGuid().ToString("N"))
-    ReadOnly Client As New HttpClient With {.BaseAddress = New Uri("http://127.0.0.1:8080/"), .Timeout = TimeSpan.FromMinutes(3)}
+    ' No cookies: every request stands for a user of its own, as ASP.NET runs one session's requests one at a time.
+    ReadOnly Client As New HttpClient(New HttpClientHandler With {.UseCookies = False}) With {.BaseAddress = New Uri("http://127.0.0.1:8080/"), .Timeout = TimeSpan.FromMinutes(3)}
 
     Public Sub New()
         Script("up")
@@ -59,11 +60,30 @@ Public Class Stack
 
     ''' <summary>Opens the page, then presses a button with a branch (the first one unless named) and a password.</summary>
     Public Function Press(app As String, button As String, password As String, Optional branch As String = Nothing) As HttpResponseMessage
-        Dim page = Open(app)
+        Return Post(app, Open(app), button, password, branch)
+    End Function
+
+    ''' <summary>Posts an opened page back with a button, a branch (the first one unless named) and a password.</summary>
+    Public Function Post(app As String, page As String, button As String, password As String, Optional branch As String = Nothing) As HttpResponseMessage
         Dim form As New Dictionary(Of String, String) From {
             {"__VIEWSTATE", Hidden(page, "__VIEWSTATE")}, {"__EVENTVALIDATION", Hidden(page, "__EVENTVALIDATION")},
             {"DropDownList1", If(branch, Options(page)(0))}, {"txtPsw", password}, {button, button}}
         Return Client.PostAsync(app & "/Default.aspx", New FormUrlEncodedContent(form)).Result
+    End Function
+
+    ''' <summary>Presses a button while other users, at the same time, keep pressing another with a wrong password and are refused.</summary>
+    Public Function PressWhileOthersAreRefused(app As String, button As String, password As String, refused As String, wrongPassword As String) As HttpResponseMessage
+        ' Both paths run once first, so that the others' clicks keep coming while the report is made.
+        Dim page = Open(app)
+        Press(app, button, password).Dispose()
+        Post(app, page, refused, wrongPassword).Dispose()
+        Dim answer = Task.Run(Function() Press(app, button, password))
+        Parallel.For(0, 3, Sub(user)
+                               Do Until answer.IsCompleted
+                                   Assert.Equal("Contraseña inválida...", Message(Post(app, page, refused, wrongPassword).Content.ReadAsStringAsync().Result))
+                               Loop
+                           End Sub)
+        Return answer.Result
     End Function
 
     Public Shared Function Options(page As String) As String()
