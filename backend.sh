@@ -58,10 +58,10 @@ up)
     # an installation has them.
     mkdir -p /C/SierraDocs/Pdv/Pdf/Reps /C/SierraDocs/Reps/Pos "/C/C:/SierraDocs/Reps/Pos"
     start sqlserver dotnet "$root/stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll" "$run/data" 1433 \
-        "BDLoc=$root/001_SieArgWeb/src/App_Data/BDLoc.sql" "BDPdv=$root/002_SiePdvWeb/src/App_Data/BDPdv.sql"
+        "BDLoc=$root/src/SieArgWeb/App_Data/BDLoc.sql" "BDPdv=$root/src/SiePdvWeb/App_Data/BDPdv.sql"
     start reportserver dotnet "$root/stubs/ReportServer/bin/Debug/net10.0/ReportServer.dll" "$run/reps" 9151
     (cd /C && MONO_IOMAP=all start fastcgi fastcgi-mono-server4 /socket=tcp:127.0.0.1:9000 \
-        "/applications=/SieArgWeb:$root/001_SieArgWeb/src,/SiePdvWeb:$root/002_SiePdvWeb/src")
+        "/applications=/SieArgWeb:$root/src/SieArgWeb,/SiePdvWeb:$root/src/SiePdvWeb")
     cat > "$run/nginx.conf" <<CONF
 pid $run/nginx.pid;
 error_log $run/nginx.log;
