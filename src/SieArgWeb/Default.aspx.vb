@@ -786,23 +786,23 @@ Partial Public Class _Default
         Try
             Dim ip_address As IPAddress
             Dim stream As Sockets.NetworkStream
-            Dim strVersion As String
+            Dim strIp As String
             Dim bytes As Byte()
-            Dim data As [Byte]()
+            Dim data As Byte()
 
             bolError = False
 
             strServidor = strServidor.Replace("http://", "")
             strServidor = strServidor.Split(":"c)(0)
-            strVersion = strServidor
+            strIp = strServidor
             ip_address = Nothing
             ' A literal IP address is used as is. A host name is resolved to its first IPv4
             ' address; GetIpV4 throws when there is none, and the Catch turns that into bolError.
             If Not IPAddress.TryParse(strServidor, ip_address) Then
-                strVersion = GetIpV4(strServidor)
+                strIp = GetIpV4(strServidor)
             End If
 
-            tcpClient.Connect(strVersion, puerto)
+            tcpClient.Connect(strIp, puerto)
             ' Get a client stream for reading and writing. 
             stream = tcpClient.GetStream()
             If stream.CanWrite And stream.CanRead Then
@@ -811,7 +811,7 @@ Partial Public Class _Default
                 stream.Write(bytes, 0, bytes.Length)
                 ' A VB array bound of n gives n + 1 bytes, so the buffer is one byte larger than
                 ' the count Read may fill; that extra byte stays zero.
-                data = New [Byte](tcpClient.ReceiveBufferSize) {}
+                data = New Byte(tcpClient.ReceiveBufferSize) {}
                 ' Read blocks until the report server answers or closes, so the download that
                 ' follows starts only after the server has replied. A single Read may return only
                 ' part of a longer reply.
@@ -895,8 +895,7 @@ Partial Public Class _Default
         Dim ipv4Str = ""
         For Each ip In entry.AddressList
             If ip.AddressFamily = Sockets.AddressFamily.InterNetwork Then
-                Dim myIpv4 = ip.ToString()
-                ipv4Str = myIpv4
+                ipv4Str = ip.ToString()
                 Exit For
             End If
         Next
