@@ -448,7 +448,7 @@ Public Class _Default
                     Try
                         mintBtn = darPdv.GetInt32(17)
                     Catch ex As Exception
-                        mintBtn = CInt("0")
+                        mintBtn = 0
                     End Try
 
                     Try
@@ -671,7 +671,7 @@ Public Class _Default
         End Try
 
         ' Convert the ArrayList to the String array to return
-        Return DirectCast(lines.ToArray(GetType(System.String)), String())
+        Return lines.ToArray(GetType(String))
     End Function
 
     ''' <summary>
@@ -679,9 +679,9 @@ Public Class _Default
     ''' 24-hour hour with an AM/PM marker.
     ''' </summary>
     Public Sub WriteErr(ByVal str As String)
-        Dim strVbCrLf As String = Date.Now.ToString("dd/MM/yyyy HH:mm:ss:ffff tt")
+        Dim strFecha As String = Date.Now.ToString("dd/MM/yyyy HH:mm:ss:ffff tt")
         Dim objWriter As New System.IO.StreamWriter(mPathPdf & "err.log", True)
-        objWriter.WriteLine("<<------------ " & strVbCrLf & " ---------->>")
+        objWriter.WriteLine("<<------------ " & strFecha & " ---------->>")
         objWriter.WriteLine(str)
         objWriter.Close()
     End Sub
